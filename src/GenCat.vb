@@ -269,16 +269,15 @@ Public Module GenCat
             Dim CatText As String = ""
             ' Cancel returns an empty string, which then becomes the top category name.
             SystemFarsiName = InputBox("Please inter solution name Cat File Generate In C:\UrSolution Name.cat", "Solution Name", GetSolutionName)
-            ' These templates are overwritten in place. Their placeholders are filled once,
-            ' and any later call in the same session reuses the first name and quid.
-            PortalFirst = PortalFirst.Replace("%SystemFarsiName%", SystemFarsiName)
-            PortalFirst = PortalFirst.Replace("%SystemName%", SystemName)
-            PortalFirst = PortalFirst.Replace("%quid%", GetQuid())
+            ' Each run fills its own copies of the templates.
+            Dim Header As String = PortalFirst.Replace("%SystemFarsiName%", SystemFarsiName)
+            Header = Header.Replace("%SystemName%", SystemName)
+            Header = Header.Replace("%quid%", GetQuid())
             ' %SystemName% is filled with the solution name here, before GenrateSubLayer runs.
             ' Its own Replace with SystemName therefore finds nothing in these two templates.
-            RationalClassTemp = RationalClassTemp.Replace("%SystemName%", GetSolutionName())
-            IRationalClassTemp = IRationalClassTemp.Replace("%SystemName%", GetSolutionName())
-            CatText += PortalFirst + vbCrLf
+            Dim ClassTemp As String = RationalClassTemp.Replace("%SystemName%", GetSolutionName())
+            Dim IClassTemp As String = IRationalClassTemp.Replace("%SystemName%", GetSolutionName())
+            CatText += Header + vbCrLf
             For Each objItem In DTE.Solution.Projects
                 ' The check is case-sensitive. Project names containing "Interface" get the
                 ' interface layer and class templates, and all others get the control class
@@ -290,13 +289,13 @@ Public Module GenCat
                         ' String.Replace fills every %quid% in a template with the same single
                         ' value. All quid and quidu fields within one emitted block are
                         ' therefore identical.
-                        CatText += RationalProject.Replace("%ProjectName%", objItem.Name).Replace("%quid%", GetQuid) + vbCrLf + GenrateSubLayer(objItem.ProjectItems, RationalClassTemp.Replace("%LayerName%", objItem.Name)) + vbCrLf + RationalProjectEnd + vbCrLf
+                        CatText += RationalProject.Replace("%ProjectName%", objItem.Name).Replace("%quid%", GetQuid) + vbCrLf + GenrateSubLayer(objItem.ProjectItems, ClassTemp.Replace("%LayerName%", objItem.Name)) + vbCrLf + RationalProjectEnd + vbCrLf
                     Catch ex As Exception
                         MsgBox("GenarateMaster" & ex.ToString())
                     End Try
                 Else
                     Try
-                        CatText += IRationalProject.Replace("%ProjectName%", objItem.Name) + vbCrLf + GenrateSubLayer(objItem.ProjectItems, IRationalClassTemp.Replace("%LayerName%", objItem.Name)) + vbCrLf + IRationalProjectEnd + vbCrLf
+                        CatText += IRationalProject.Replace("%ProjectName%", objItem.Name).Replace("%quid%", GetQuid) + vbCrLf + GenrateSubLayer(objItem.ProjectItems, IClassTemp.Replace("%LayerName%", objItem.Name)) + vbCrLf + IRationalProjectEnd + vbCrLf
                     Catch ex As Exception
                         MsgBox("GenarateMaster" & ex.ToString())
                     End Try
@@ -354,9 +353,8 @@ Public Module GenCat
                 Else
                     If Not (objItem Is Nothing) Then
                         Try
-                            ' Non-source items with zero or one child are skipped entirely,
-                            ' including a folder that holds a single file.
-                            If (objItem.ProjectItems.Count > 1) Then
+                            ' Non-source items with no child are skipped entirely.
+                            If (objItem.ProjectItems.Count > 0) Then
                                 ' Filling %quid% in RationalType here fixes one value for
                                 ' every class generated beneath this folder. The class-level
                                 ' Replace further down then finds no placeholder left.
@@ -436,19 +434,16 @@ Public Module GenCat
                             IsTrue = False
 
                         End If
-                        ' The "Public" Replace runs after the name and result type are filled
-                        ' in, so "Public" inside either of them is rewritten too. Only the
-                        ' documentation is filled later and is left alone. Access maps as
-                        ' vsCMAccessPrivate to Private, and vsCMAccessProject to
+                        ' The "Public" Replace runs before the name, result type and
+                        ' documentation are filled in, so only opExportControl takes the access.
+                        ' Access maps as vsCMAccessPrivate to Private, and vsCMAccessProject to
                         ' vsCMAccessPublic to Public. Double quotes in the doc comment become
                         ' \" so the quoted field stays closed.
-                        strDocument += Operation.Replace("%quid%", GetQuid()).Replace("%Operation%", objFunction.Name).Replace("%result%", objFunction.Type.AsString).Replace("Public", objFunction.Access.ToString.Replace("Project", "Public")).Replace("vsCMAccess", "").Replace("%documation%", objFunction.Comment.Replace("""", "\"""))
+                        strDocument += Operation.Replace("Public", objFunction.Access.ToString.Replace("Project", "Public")).Replace("vsCMAccess", "").Replace("%quid%", GetQuid()).Replace("%Operation%", objFunction.Name).Replace("%result%", objFunction.Type.AsString).Replace("%documation%", objFunction.Comment.Replace("""", "\"""))
 
 
-                        ' A parameter list is written only when there are two or more
-                        ' parameters. A method with a single parameter appears with no
-                        ' parameters.
-                        If (Params.Count > 1) Then
+                        ' A parameter list is written when the method has parameters.
+                        If (Params.Count > 0) Then
                             Dim IsTrue2 As Boolean = True
                             For Each objParamElement In Params
                                 objParameter = objParamElement

@@ -19,4 +19,59 @@ Public Class CatalogueTests
         Assert.Contains("(object ClassAttribute ""Name""", Cat)
         Assert.EndsWith(")logical_presentations 	(list unit_reference_list)) " & vbCrLf, Cat)
     End Sub
+
+    <Fact>
+    Public Sub ListsEveryParameterOfAMethodAndNoneWhereItHasNone()
+        Assert.Contains("(object Parameter ""id""", Operation("Delete"))
+        Assert.DoesNotContain("parameters", Operation("Save"))
+    End Sub
+
+    <Fact>
+    Public Sub GivesAFolderThatHoldsOneClassItsCategory()
+        Dim folder = Cat.IndexOf("(object Class_Category ""Models""")
+        Assert.True(folder >= 0)
+        Assert.True(Cat.IndexOf("(object Class ""Order"" ", folder) > folder)
+    End Sub
+
+    <Fact>
+    Public Sub WritesTheAccessLevelIntoOpExportControlAlone()
+        Assert.Contains("result 	""PublicKey""", Operation("GetPublicKey"))
+        Assert.Contains("opExportControl 	""Private""", Operation("GetPublicKey"))
+        Assert.Contains("opExportControl 	""Protected""", Operation("Load"))
+        Assert.Contains("opExportControl 	""Public""", Operation("Save"))
+        Assert.Contains("opExportControl 	""Public""", Operation("Find"))
+    End Sub
+
+    <Fact>
+    Public Sub WritesAnInterfaceProjectWithTheInterfaceTemplatesAndAQuid()
+        Dim layer = Cat.Substring(Cat.IndexOf("(object Class_Category ""ShopInterface"""))
+        Assert.DoesNotContain("%quid%", Cat)
+        Assert.DoesNotContain("stereotype 	""layer""", layer)
+        Assert.Contains("stereotype 	""Interface""", layer)
+        Assert.Contains("Tiers Infrastructure::IShopInterfaceBase", layer)
+        Assert.Contains("(object Operation ""Count""", layer)
+    End Sub
+
+    <Fact>
+    Public Sub EscapesQuotesInAComment()
+        Assert.Contains("documentation 	""Finds a \""customer\""" & vbCrLf & "by id""", Operation("Find"))
+    End Sub
+
+    <Fact>
+    Public Sub LeavesOutAssemblyInfoAndNestsAFileWithDependents()
+        Assert.DoesNotContain("AssemblyInfo", Cat)
+        Dim nested = Cat.IndexOf("(object Class_Category ""Form1.cs""")
+        Assert.True(nested >= 0)
+        Assert.True(Cat.IndexOf("(object Class ""Form1.Designer"" ", nested) > nested)
+    End Sub
+
+    <Fact>
+    Public Sub FillsEachRunsOwnNameAndQuids()
+        Dim other = Catalogue("Mall", "Mall System")
+        Assert.Contains("(object Class_Category ""Mall System""", other)
+        Assert.DoesNotContain("Shop System", other)
+        Assert.Contains("::Mall.Shop::", other)
+        Dim quid = Function(text As String) text.Substring(text.IndexOf("quid"), 30)
+        Assert.NotEqual(quid(Cat), quid(other))
+    End Sub
 End Class
