@@ -555,7 +555,7 @@ Public Module GenCat
     Public Class RationalBase
         Private Name As String = "RationalBase"
         Private quid As String
-        Private subObject() As RationalBase
+        Private subObject() As RationalBase = {}
         Private documentation As String
         Public Sub New()
         End Sub
@@ -567,7 +567,7 @@ Public Module GenCat
         ''' reference. Calls through Object get the default ToString.
         ''' </summary>
         Public Shadows Function ToString() As String
-            Return "(object " & Name & " " & vbCrLf & "    quid    	""" & quid & """" & vbCrLf & "   " & subObject.ToString & vbCrLf & ")" & vbCrLf
+            Return "(object " & Name & " " & vbCrLf & "    quid    	""" & quid & """" & vbCrLf & "   " & String.Concat(subObject.Select(Function(o) o.ToString())) & vbCrLf & ")" & vbCrLf
         End Function
     End Class
     Public Class Portal
