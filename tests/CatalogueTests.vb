@@ -8,6 +8,13 @@ Public Class CatalogueTests
         Return Cat.Substring(start, Cat.IndexOf(New String(ControlChars.Tab, 4) & ") ", start) - start)
     End Function
 
+    ''' <summary>The catalogue has the category, and the class after it.</summary>
+    Private Shared Sub AssertCategoryHolds(category As String, className As String)
+        Dim start = Cat.IndexOf("(object Class_Category """ & category & """")
+        Assert.True(start >= 0, category & " has no category")
+        Assert.True(Cat.IndexOf("(object Class """ & className & """ ", start) > start, className & " is not in " & category)
+    End Sub
+
     <Fact>
     Public Sub CataloguesTheSolutionsProjectsClassesOperationsAndAttributes()
         Assert.StartsWith("(object Petal", Cat)
@@ -28,9 +35,7 @@ Public Class CatalogueTests
 
     <Fact>
     Public Sub GivesAFolderThatHoldsOneClassItsCategory()
-        Dim folder = Cat.IndexOf("(object Class_Category ""Models""")
-        Assert.True(folder >= 0)
-        Assert.True(Cat.IndexOf("(object Class ""Order"" ", folder) > folder)
+        AssertCategoryHolds("Models", "Order")
     End Sub
 
     <Fact>
@@ -60,9 +65,7 @@ Public Class CatalogueTests
     <Fact>
     Public Sub LeavesOutAssemblyInfoAndNestsAFileWithDependents()
         Assert.DoesNotContain("AssemblyInfo", Cat)
-        Dim nested = Cat.IndexOf("(object Class_Category ""Form1.cs""")
-        Assert.True(nested >= 0)
-        Assert.True(Cat.IndexOf("(object Class ""Form1.Designer"" ", nested) > nested)
+        AssertCategoryHolds("Form1.cs", "Form1.Designer")
     End Sub
 
     <Fact>
