@@ -96,7 +96,7 @@ Public Module GenCat
                               "			(object Realize_Relationship " & vbCrLf & _
                               "			    quid       	""%quid%"" " & vbCrLf & _
                               "			    stereotype 	""Implementation"" " & vbCrLf & _
-                              "			    supplier   	""Logical View::Design Model::%SystemFarsiName%::%SystemName%.%LayerName%::%SystemName%.LayerName.Interfaces::I%ClassName%BFL"" " & vbCrLf & _
+                              "			    supplier   	""Logical View::Design Model::%SystemFarsiName%::%SystemName%.%LayerName%::%SystemName%.%LayerName%.Interfaces::I%ClassName%BFL"" " & vbCrLf & _
                               "			    quidu      	""%quid%"")) " & vbCrLf
     ''' <summary>
     ''' Closes the Class object opened by RationalClassTemp, after its operations and
@@ -355,13 +355,10 @@ Public Module GenCat
                         Try
                             ' Non-source items with no child are skipped entirely.
                             If (objItem.ProjectItems.Count > 0) Then
-                                ' Filling %quid% in RationalType here fixes one value for
-                                ' every class generated beneath this folder. The class-level
-                                ' Replace further down then finds no placeholder left.
                                 ' %LayerName% was already filled with the project name by the
                                 ' caller, so that Replace changes nothing and nested classes
                                 ' keep the project as their layer.
-                                CatText += RationalProject.Replace("%quid%", GetQuid()).Replace("%quid%", GetQuid()).Replace("%ProjectName%", objItem.Name) + vbCrLf + GenrateSubLayer(objItem.ProjectItems, RationalType.Replace("%quid%", GetQuid()).Replace("%LayerName%", objItem.Name)) + vbCrLf + RationalProjectEnd + vbCrLf
+                                CatText += RationalProject.Replace("%quid%", GetQuid()).Replace("%quid%", GetQuid()).Replace("%ProjectName%", objItem.Name) + vbCrLf + GenrateSubLayer(objItem.ProjectItems, RationalType.Replace("%LayerName%", objItem.Name)) + vbCrLf + RationalProjectEnd + vbCrLf
                             End If
                         Catch ex As Exception
                             MsgBox("GenarateMaster" & ex.ToString())
@@ -396,10 +393,10 @@ Public Module GenCat
         prjItem = DTE.ActiveDocument.ProjectItem
 
         objFileCodeModel = prjItem.FileCodeModel()
-        ' Only the first top-level code element is read. Only classes found directly among its
-        ' members are scanned, such as classes inside a namespace. A class declared at file
-        ' top level, or nested deeper, is not reached.
-        objElement = objFileCodeModel.CodeElements.Item(1)
+        ' Only the first top-level code element after the using directives is read. Only classes
+        ' found directly among its members are scanned, such as classes inside a namespace. A
+        ' class declared at file top level, or nested deeper, is not reached.
+        objElement = objFileCodeModel.CodeElements.Cast(Of CodeElement)().First(Function(e) e.Kind <> vsCMElement.vsCMElementImportStmt)
 
         ep = objElement.GetStartPoint(vsCMPart.vsCMPartHeader).CreateEditPoint
         Dim IsTrue As Boolean = True
@@ -487,10 +484,10 @@ Public Module GenCat
     End Function
     Private Function GetSolutionName() As String
         Dim Solutionname As String = DTE.Solution.FullName
-        ' Cuts at the first ".s", then keeps what follows the last backslash. For example,
+        ' Cuts at the last ".s", then keeps what follows the last backslash. For example,
         ' "D:\Work\App.sln" becomes "D:\Work\App", then "App". If the path has no ".s",
         ' Substring gets length -1 and throws.
-        Solutionname = Solutionname.Substring(0, Solutionname.IndexOf(".s"))
+        Solutionname = Solutionname.Substring(0, Solutionname.LastIndexOf(".s"))
         Dim i, j As Integer
         Do
             i = j

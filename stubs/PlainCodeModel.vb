@@ -4,9 +4,10 @@
 Public Class PlainCodeModel
     Public ReadOnly Property CodeElements As CodeElements
 
-    ''' <summary>The file's top-level namespaces and types.</summary>
+    ''' <summary>The file's using directives, then its top-level namespaces and types.</summary>
     Public Sub New(path As String)
-        CodeElements = PlainCodeElement.Many(CSharpSyntaxTree.ParseText(File.ReadAllText(path)).GetCompilationUnitRoot().Members)
+        Dim root = CSharpSyntaxTree.ParseText(File.ReadAllText(path)).GetCompilationUnitRoot()
+        CodeElements = PlainCodeElement.Many(root.Usings.Cast(Of SyntaxNode)().Concat(root.Members))
     End Sub
 End Class
 
@@ -48,6 +49,7 @@ Public Class PlainCodeElement
     Public ReadOnly Property Kind As vsCMElement
         Get
             Select Case True
+                Case TypeOf Node Is UsingDirectiveSyntax : Return vsCMElement.vsCMElementImportStmt
                 Case TypeOf Node Is BaseNamespaceDeclarationSyntax : Return vsCMElement.vsCMElementNamespace
                 Case TypeOf Node Is ClassDeclarationSyntax : Return vsCMElement.vsCMElementClass
                 Case TypeOf Node Is InterfaceDeclarationSyntax : Return vsCMElement.vsCMElementInterface

@@ -24,6 +24,7 @@ Public Class CatalogueTests
         Assert.Contains("(object Parameter ""name""", Operation("Find"))
         Assert.Contains("result 	""Customer""", Operation("Find"))
         Assert.Contains("(object ClassAttribute ""Name""", Cat)
+        Assert.Contains("supplier   	""Logical View::Design Model::Shop System::Shop.Shop::Shop.Shop.Interfaces::ICustomerBFL"" ", Cat)
         Assert.EndsWith(")logical_presentations 	(list unit_reference_list)) " & vbCrLf, Cat)
     End Sub
 
@@ -36,6 +37,17 @@ Public Class CatalogueTests
     <Fact>
     Public Sub GivesAFolderThatHoldsOneClassItsCategory()
         AssertCategoryHolds("Models", "Order")
+    End Sub
+
+    <Fact>
+    Public Sub ReadsTheClassesOfAFileThatStartsWithUsingDirectives()
+        Assert.Contains("result 	""decimal""", Operation("Charge"))
+    End Sub
+
+    <Fact>
+    Public Sub GivesEachClassInAFolderItsOwnQuid()
+        Dim quid = Function(className As String) Cat.Substring(Cat.IndexOf("quid", Cat.IndexOf("(object Class """ & className & """ ")), 30)
+        Assert.NotEqual(quid("Invoice"), quid("Receipt"))
     End Sub
 
     <Fact>

@@ -21,6 +21,9 @@ Public Module Sample
     }
 }"},
         {"Shop/Models/Order.cs", "namespace Shop.Models { public class Order { public decimal Total() { return 0; } } }"},
+        {"Shop/Billing/Invoice.cs", "using System;
+namespace Shop.Billing { public class Invoice { public decimal Charge() { return 0; } } }"},
+        {"Shop/Billing/Receipt.cs", "namespace Shop.Billing { public class Receipt { } }"},
         {"Shop/Form1.cs", "namespace Shop { public partial class Form1 { } }"},
         {"Shop/Form1.Designer.cs", "namespace Shop { partial class Form1 { private void InitializeComponent() { } } }"},
         {"Shop/Form1.resx", "<root/>"},
