@@ -223,7 +223,7 @@ Public Module GenCat
         OuptWpane = GetOutputWindowPane("Code Generator Messages", True)
         OuptWpane.OutputString(OutStr)
         ' Ends each message with CR LF so successive calls land on separate lines.
-        OuptWpane.OutputString((ChrW(13) & ChrW(10)))
+        OuptWpane.OutputString(vbCrLf)
     End Sub
     Public Function GetOutputWindowPane(ByVal Name As String, Optional ByVal show As Boolean = True) As OutputWindowPane
         Dim win As Window
