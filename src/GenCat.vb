@@ -418,10 +418,6 @@ Public Module GenCat
                         objFunction = objElement
                         ep.MoveToPoint(objFunction.GetStartPoint(vsCMPart.vsCMPartHeader))
                         Dim Params As CodeElements = objFunction.Parameters
-                        If objFunction.Name.IndexOf("GetForeignKeyValueOf") <> -1 Then
-                            Dim strss As Object = ""
-
-                        End If
 
                         ' The Operations list is opened on the first function only and closed
                         ' once after the loop. With no functions, neither the opening nor the
@@ -474,7 +470,7 @@ Public Module GenCat
                 AttrIsTrue = False
 
             End If
-            strDocument += Attribute.Replace("%quid%", GetQuid()).Replace("%attribute%", CType(objProp, CodeProperty).Name).Replace("%type%", objProp.Type.AsString)
+            strDocument += Attribute.Replace("%quid%", GetQuid()).Replace("%attribute%", objProp.Name).Replace("%type%", objProp.Type.AsString)
         Next
         If Not AttrIsTrue Then
             strDocument += AttributesEnd
