@@ -399,7 +399,7 @@ Public Module GenCat
         objElement = objFileCodeModel.CodeElements.Cast(Of CodeElement)().First(Function(e) e.Kind <> vsCMElement.vsCMElementImportStmt)
 
         ep = objElement.GetStartPoint(vsCMPart.vsCMPartHeader).CreateEditPoint
-        Dim IsTrue As Boolean = True
+        Dim IsFirstOperation As Boolean = True
 
         ' Properties of every scanned class are gathered into one list. They are written after
         ' all operations, so they form a single attribute block for the file.
@@ -422,9 +422,9 @@ Public Module GenCat
                         ' The Operations list is opened on the first function only and closed
                         ' once after the loop. With no functions, neither the opening nor the
                         ' closing text is written.
-                        If IsTrue Then
+                        If IsFirstOperation Then
                             strDocument += OperationsStart
-                            IsTrue = False
+                            IsFirstOperation = False
 
                         End If
                         ' The "Public" Replace runs before the name, result type and
@@ -437,16 +437,16 @@ Public Module GenCat
 
                         ' A parameter list is written when the method has parameters.
                         If (Params.Count > 0) Then
-                            Dim IsTrue2 As Boolean = True
+                            Dim IsFirstParameter As Boolean = True
                             For Each objParamElement In Params
                                 objParameter = objParamElement
-                                If IsTrue2 Then
+                                If IsFirstParameter Then
                                     strDocument += ParameterStart
-                                    IsTrue2 = False
+                                    IsFirstParameter = False
                                 End If
                                 strDocument += Parameter.Replace("%quid%", GetQuid()).Replace("%parameter%", objParameter.Name).Replace("%type%", objParameter.Type.AsString)
                             Next
-                            If (Not IsTrue2) Then
+                            If (Not IsFirstParameter) Then
                                 strDocument += ParameterEnd
                             End If
                         End If
@@ -457,22 +457,22 @@ Public Module GenCat
                 Next
             End If
         Next
-        If Not IsTrue Then
+        If Not IsFirstOperation Then
             strDocument += OperationsEnd
         End If
-        Dim AttrIsTrue As Boolean = True
+        Dim IsFirstAttribute As Boolean = True
 
 
         For Each objProp As Object In propArray
 
-            If AttrIsTrue Then
+            If IsFirstAttribute Then
                 strDocument += AttributesStart
-                AttrIsTrue = False
+                IsFirstAttribute = False
 
             End If
             strDocument += Attribute.Replace("%quid%", GetQuid()).Replace("%attribute%", objProp.Name).Replace("%type%", objProp.Type.AsString)
         Next
-        If Not AttrIsTrue Then
+        If Not IsFirstAttribute Then
             strDocument += AttributesEnd
         End If
 
